@@ -1,0 +1,13 @@
+Public Class MainForm
+
+    Public Sub New()
+        MyBase.New()
+
+        'この呼び出しは Windows フォーム デザイナで必要です。
+        InitializeComponent()
+
+        'InitializeComponent() 呼び出しの後で初期化を追加します。
+
+    End Sub
+
+End Class
