@@ -11,7 +11,6 @@ Partial Public Class SftpTransfer
     Private L As Logger = New Logger()
 
     ' 日付変換
-    Dim culture As System.Globalization.CultureInfo = New System.Globalization.CultureInfo("oťȮ͈ё")
     Dim dateTimeStyles = System.Globalization.DateTimeStyles.AssumeLocal
 
     Public Function UploadFileWithRetry(ByVal filePath As String) As Object

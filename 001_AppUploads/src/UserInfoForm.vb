@@ -167,8 +167,8 @@ Public Class UserInfoForm
                 Catch ex As Exception
 
                 End Try
-                If kekka("TH") = File_path.RCD_NG Then
-                    MessageBox.Show(CType(kekka("naiyou"), String))
+                If kekka("qšɥ") = File_path.RCD_NG Then
+                    MessageBox.Show(CType(kekka(File_path.MSG_KEY), String))
                     Exit Sub
                 End If
             End If

@@ -103,7 +103,7 @@ Public Class FileUploader
 
                 Dim uriDir As New Uri(UpLordURI)
                 Dim ftpReqDir As FtpWebRequest = CType(FtpWebRequest.Create(UpLordURI), FtpWebRequest)
-                ftpReqDir.Credentials = New NetworkCredential(Form1Window.Server_userID, Form1Window.Server_UserPassword)
+                ftpReqDir.Credentials = New NetworkCredential(Form1.Server_userID, Form1.Server_UserPassword)
                 ftpReqDir.Method = WebRequestMethods.Ftp.UploadFile
                 If Last_Hantei = True Then
                     ftpReqDir.KeepAlive = False
@@ -141,7 +141,7 @@ Public Class FileUploader
                 Dim uriFile As New Uri(UpLordURI)
                 Dim strFileName As String = UpLordFileName  '' アップロードするファイル名
                 Dim ftpReq As FtpWebRequest = CType(FtpWebRequest.Create(uriDir), FtpWebRequest)
-                ftpReq.Credentials = New NetworkCredential(Form1Window.Server_userID, Form1Window.Server_UserPassword)
+                ftpReq.Credentials = New NetworkCredential(Form1.Server_userID, Form1.Server_UserPassword)
                 ftpReq.Method = WebRequestMethods.Ftp.GetFileSize
                 If Last_Hantei = True Then
                     ftpReq.KeepAlive = False
@@ -226,7 +226,7 @@ Public Class DialogLauncher
     Public Shared Sub ShowMainDialog()
 
 
-        MainDialog.Instance.ShowDialog()
+        UserInfoForm.ShowDialog()
 
     End Sub
 End Class
@@ -284,7 +284,7 @@ Public Class FileDownloader
             DWNLD_KAIsu = DWNLD_KAIsu + 1
             Dim uriFile As New Uri(DownloadFileUri)
             Dim ftpReq As FtpWebRequest = CType(FtpWebRequest.Create(uriFile), FtpWebRequest)
-            ftpReq.Credentials = New NetworkCredential(Form1Window.Server_userID, Form1Window.Server_UserPassword)
+            ftpReq.Credentials = New NetworkCredential(Form1.Server_userID, Form1.Server_UserPassword)
             ftpReq.Method = WebRequestMethods.Ftp.GetFileSize
 
 
@@ -311,7 +311,7 @@ Public Class FileDownloader
 
             Dim uriFile2 As New Uri(DownloadFileUri)
             Dim ftpReq2 As FtpWebRequest = CType(FtpWebRequest.Create(uriFile2), FtpWebRequest)
-            ftpReq2.Credentials = New NetworkCredential(Form1Window.Server_userID, Form1Window.Server_UserPassword)
+            ftpReq2.Credentials = New NetworkCredential(Form1.Server_userID, Form1.Server_UserPassword)
             ftpReq2.Method = WebRequestMethods.Ftp.GetFileSize
 
 
@@ -348,7 +348,7 @@ Public Class FileDownloader
 
 
             Dim ftpReq3 As FtpWebRequest = CType(FtpWebRequest.Create(uriFile3), FtpWebRequest)
-            ftpReq3.Credentials = New NetworkCredential(Form1Window.Server_userID, Form1Window.Server_UserPassword)
+            ftpReq3.Credentials = New NetworkCredential(Form1.Server_userID, Form1.Server_UserPassword)
             ftpReq3.Method = WebRequestMethods.Ftp.DownloadFile
             If Last_Hantei = True Then
                 ftpReq3.KeepAlive = False
@@ -384,7 +384,7 @@ Public Class FileDownloader
         'FTPダウンロード後にFTP接続を終了させる
         Dim uriDirF As New Uri(DownloadFileUri)
         Dim ftpReqDirF As FtpWebRequest = CType(FtpWebRequest.Create(uriDirF), FtpWebRequest)
-        ftpReqDirF.Credentials = New NetworkCredential(Form1Window.Server_userID, Form1Window.Server_UserPassword)
+        ftpReqDirF.Credentials = New NetworkCredential(Form1.Server_userID, Form1.Server_UserPassword)
         ftpReqDirF.Method = WebRequestMethods.Ftp.GetFileSize
         If Last_Hantei = True Then
             ftpReqDirF.KeepAlive = False

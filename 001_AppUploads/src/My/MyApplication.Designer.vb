@@ -12,7 +12,7 @@ Namespace My
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = Global.App.Uploads.Form1Window
+            Me.MainForm = Global.App.Uploads.Form1
         End Sub
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _

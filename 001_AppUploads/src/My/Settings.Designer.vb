@@ -301,6 +301,42 @@ Namespace My
                 Me("RepOutputPaht") = value
             End Set
         End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public Property Server_Adress() As String
+            Get
+                Return CType(Me("Server_Adress"),String)
+            End Get
+            Set
+                Me("Server_Adress") = value
+            End Set
+        End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public Property Server_userID() As String
+            Get
+                Return CType(Me("Server_userID"),String)
+            End Get
+            Set
+                Me("Server_userID") = value
+            End Set
+        End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public Property Server_UserPassword() As String
+            Get
+                Return CType(Me("Server_UserPassword"),String)
+            End Get
+            Set
+                Me("Server_UserPassword") = value
+            End Set
+        End Property
     End Class
 End Namespace
 
