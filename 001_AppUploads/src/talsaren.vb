@@ -74,7 +74,7 @@ Public Class FileUploader
         If St.UserType = "SYS" Then
 
             Dim ハッシ結果 As New Hashtable
-            If Path.GetExtension(UpLordFileName) = "*.zip" Or Path.GetExtension(UpLordFileName) = "<EXTENSION>" Then
+            If Path.GetExtension(UpLordFileName) = ".zip" Or Path.GetExtension(UpLordFileName) = "<EXTENSION>" Then
 
                 ハッシ結果 = CType(Sf.UploadFileWithRetry(UpLordFileName), Hashtable)
                 ハッシ返す = ハッシ結果

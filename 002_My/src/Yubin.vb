@@ -43,8 +43,14 @@ Public Class Yubin
             code = Value
 
             ' Compared as exact strings, so the value must be written exactly as in the file's
-            ' first column. The first matching row wins on duplicates; if nothing matches, the
-            ' previous address values stay.
+            ' first column. The first matching row wins on duplicates; if nothing matches, no
+            ' address is given.
+            paddrkana1 = Nothing
+            paddrkana2 = Nothing
+            paddrkana3 = Nothing
+            paddress1 = Nothing
+            paddress2 = Nothing
+            paddress3 = Nothing
             For i = 0 To 130000
                 ' 郵便番号一致したら読込
                 If code = pcode(i) Then
