@@ -1,5 +1,3 @@
-Imports Renci.SshNet
-
 Public Class RegistrationTests
 
     Private ReadOnly main As Form1 = Local.UseServers()

@@ -1,6 +1,4 @@
-Imports System.Net
-
-Public Class SftpTransferTests
+Public Class TransferTests
 
     Private ReadOnly config As AppConfig = AppConfig.GetInstance()
     Private ReadOnly folder As String = Local.NewFolder()
@@ -50,18 +48,6 @@ Public Class SftpTransferTests
         Dim files As List(Of String) = New SftpTransfer().DownloadPdfFiles("secret")
 
         Assert.Contains(Local.Home & "/" & name & "/result.txt", files)
-    End Sub
-
-End Class
-
-Public Class FtpTransferTests
-
-    Private ReadOnly config As AppConfig = AppConfig.GetInstance()
-    Private ReadOnly folder As String = Local.NewFolder()
-    Private ReadOnly name As String = Guid.NewGuid().ToString("N")
-
-    Public Sub New()
-        Local.UseServers()
     End Sub
 
     <Fact>
