@@ -15,9 +15,9 @@ Public Class Crypto
         Using rng As New RNGCryptoServiceProvider()
             rng.GetBytes(salt)
         End Using
-        Using aes As Aes = CreateAes(password, salt), ms As New MemoryStream()
+        Using cipher As Aes = CreateAes(password, salt), ms As New MemoryStream()
             ms.Write(salt, 0, salt.Length)
-            Using cs As New CryptoStream(ms, aes.CreateEncryptor(), CryptoStreamMode.Write)
+            Using cs As New CryptoStream(ms, cipher.CreateEncryptor(), CryptoStreamMode.Write)
                 Dim data As Byte() = Encoding.UTF8.GetBytes(text)
                 cs.Write(data, 0, data.Length)
             End Using
@@ -29,8 +29,8 @@ Public Class Crypto
         Dim data As Byte() = Convert.FromBase64String(text)
         Dim salt(SaltSize - 1) As Byte
         Array.Copy(data, salt, SaltSize)
-        Using aes As Aes = CreateAes(password, salt), ms As New MemoryStream()
-            Using cs As New CryptoStream(ms, aes.CreateDecryptor(), CryptoStreamMode.Write)
+        Using cipher As Aes = CreateAes(password, salt), ms As New MemoryStream()
+            Using cs As New CryptoStream(ms, cipher.CreateDecryptor(), CryptoStreamMode.Write)
                 cs.Write(data, SaltSize, data.Length - SaltSize)
             End Using
             Return Encoding.UTF8.GetString(ms.ToArray())
@@ -39,10 +39,10 @@ Public Class Crypto
 
     Private Function CreateAes(ByVal password As String, ByVal salt As Byte()) As Aes
         Using kdf As New Rfc2898DeriveBytes(password, salt, Iterations)
-            Dim aes As Aes = Aes.Create()
-            aes.Key = kdf.GetBytes(32)
-            aes.IV = kdf.GetBytes(16)
-            Return aes
+            Dim cipher As Aes = Aes.Create()
+            cipher.Key = kdf.GetBytes(32)
+            cipher.IV = kdf.GetBytes(16)
+            Return cipher
         End Using
     End Function
 
