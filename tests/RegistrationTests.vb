@@ -93,4 +93,40 @@ Public Class RegistrationTests
         Assert.Empty(main.IDList.Items)
     End Sub
 
+    <Fact>
+    Public Sub Reading_a_patient_record_takes_the_character_set_and_the_instance_uid()
+        Dim uid As String = "1.2.392.200036.91162"
+        Dim record As New PatientRecord With {.DICOMFILE_FULLPATH = Dicom(&H80005, "CS", "ISO_IR 100", &H80018, "UI", uid, &H80020, "DA", "20261215", &H80030, "TM", "101530")}
+
+        ' The examination date is joined with hidden strings that Date.Parse does not take, so the load ends there.
+        Assert.IsType(Of FormatException)(Xunit.Record.Exception(AddressOf record.LoadDicomFile))
+        Assert.Equal("ISO_IR 100", record.CharacterSet.TrimEnd(ChrW(0)))
+        Assert.Equal(uid, record.SOP_Instance_UID.TrimEnd(ChrW(0)))
+
+        ' No character set, and the file's last byte is the first byte of the tag that is looked for.
+        record.DICOMFILE_FULLPATH = Dicom(&H80018, "UI", uid, &H80020, "DA", "20261215", &H80030, "TM", "101530")
+        Assert.IsType(Of FormatException)(Xunit.Record.Exception(AddressOf record.LoadDicomFile))
+        Assert.Equal(uid, record.SOP_Instance_UID.TrimEnd(ChrW(0)))
+    End Sub
+
+    ' An explicit VR little endian file: preamble, DICM, the transfer syntax, the given elements
+    ' (tag, VR, value, ...) and pixel data whose last byte is 8.
+    Private Function Dicom(ByVal ParamArray elements As Object()) As String
+        Dim data As New List(Of Byte)(New Byte(127) {})
+        data.AddRange(Text.Encoding.ASCII.GetBytes("DICM"))
+        elements = New Object() {&H20010, "UI", "1.2.840.10008.1.2.1" & ChrW(0)}.Concat(elements).ToArray()
+        For e As Integer = 0 To elements.Length - 1 Step 3
+            data.AddRange(BitConverter.GetBytes(CUShort(elements(e) >> 16)))
+            data.AddRange(BitConverter.GetBytes(CUShort(elements(e) And &HFFFF)))
+            data.AddRange(Text.Encoding.ASCII.GetBytes(elements(e + 1)))
+            data.AddRange(BitConverter.GetBytes(CUShort(elements(e + 2).Length)))
+            data.AddRange(Text.Encoding.ASCII.GetBytes(elements(e + 2)))
+        Next
+        data.AddRange(New Byte(10000) {})
+        data(data.Count - 1) = 8
+        Dim file As String = Path.Combine(Local.NewFolder(), "image.dcm")
+        IO.File.WriteAllBytes(file, data.ToArray())
+        Return file
+    End Function
+
 End Class

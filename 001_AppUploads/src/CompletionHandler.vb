@@ -18,7 +18,7 @@ Public Class CompletionHandler
 
     ' 日付文字列(yyyyMMdd)を表示用の文字列にする
     Public Function JIKAN_KEIKA_PH3(ByVal text As String, ByVal mode As Integer) As Object
-        Return Date.ParseExact(text.Trim(), "yyyyMMdd", Globalization.CultureInfo.InvariantCulture).ToString("yyyy/MM/dd")
+        Return Date.ParseExact(text.Trim(ChrW(0), " "c), "yyyyMMdd", Globalization.CultureInfo.InvariantCulture).ToString("yyyy/MM/dd")
     End Function
 
 End Class

@@ -125,6 +125,7 @@ Public Class PatientRecord
             bs = File.ReadAllBytes(cDICOMFILE_FULLPATH) 'ファイルを開く
             k = 0
         Catch ex2 As Exception
+            DICOM_HANTEI = 1
             Return
         End Try
 
@@ -154,7 +155,7 @@ Public Class PatientRecord
         While True
             pos = Array.IndexOf(bs, idns(0), k)
 
-            If (pos < 0) Or ((k + idns.Length - 1) >= bs.Length) Then
+            If (pos < 0) Or ((pos + idns.Length - 1) >= bs.Length) Then
                 pos = -1
                 FLAG_Found = False
                 Exit While
@@ -207,7 +208,8 @@ Public Class PatientRecord
 
         ret_CharSet = ret_CharSet.Replace("!", "")
         ret_CharSet = ret_CharSet.Replace(Chr(&HB), "")
-        ret_CharSet = Mid(ret_CharSet, 1, InStr(ret_CharSet, Chr(&H1)) - 1)
+        ret_CharSet = Mid(ret_CharSet, 1, InStr(ret_CharSet & Chr(&H1), Chr(&H1)) - 1)
+        CharacterSet = ret_CharSet
 
         k = 0
 
@@ -216,7 +218,7 @@ Public Class PatientRecord
         While True
             pos = Array.IndexOf(bs, idn2s(0), k)
 
-            If (pos < 0) Or ((k + idn2s.Length - 1) >= bs.Length) Then
+            If (pos < 0) Or ((pos + idn2s.Length - 1) >= bs.Length) Then
                 pos = -1
                 FLAG_Found = False
                 Exit While
@@ -272,7 +274,7 @@ Public Class PatientRecord
             pos = Array.IndexOf(bs, idn3s(0), k)
 
 
-            If (pos < 0) Or ((k + idn3s.Length - 1) >= bs.Length) Then
+            If (pos < 0) Or ((pos + idn3s.Length - 1) >= bs.Length) Then
                 pos = -1
                 FLAG_Found = False
                 Exit While
@@ -329,7 +331,7 @@ Public Class PatientRecord
         SOP_Instance_UID = SOP_Instance_UID.Trim()
 
         SOP_Instance_UID = SOP_Instance_UID.Replace("!", "")
-        SOP_Instance_UID = Mid(SOP_Instance_UID, 1, InStr(SOP_Instance_UID, Chr(&H1)) - 1)
+        SOP_Instance_UID = Mid(SOP_Instance_UID, 1, InStr(SOP_Instance_UID & Chr(&H1), Chr(&H1)) - 1)
 
 
         k = 0
@@ -341,7 +343,7 @@ Public Class PatientRecord
             pos = Array.IndexOf(bs, idn4s(0), k)
 
 
-            If (pos < 0) Or ((k + idn4s.Length - 1) >= bs.Length) Then
+            If (pos < 0) Or ((pos + idn4s.Length - 1) >= bs.Length) Then
                 pos = -1
                 FLAG_Found = False
                 Exit While
@@ -404,7 +406,7 @@ Public Class PatientRecord
         While True
             pos = Array.IndexOf(bs, idne(0), k)
 
-            If (pos < 0) Or ((k + idne.Length - 1) >= bs.Length) Then
+            If (pos < 0) Or ((pos + idne.Length - 1) >= bs.Length) Then
                 pos = -1
                 FLAG_Found = False
                 Exit While
@@ -471,7 +473,7 @@ Public Class PatientRecord
         While True
             pos = Array.IndexOf(bs, idn4s(0), k)
 
-            If (pos < 0) Or ((k + idn4s.Length - 1) >= bs.Length) Then
+            If (pos < 0) Or ((pos + idn4s.Length - 1) >= bs.Length) Then
                 pos = -1
                 FLAG_Found = False
                 Exit While
@@ -523,7 +525,7 @@ Public Class PatientRecord
             pos = Array.IndexOf(bs, idn4s(0), k)
 
 
-            If (pos < 0) Or ((k + idn4s.Length - 1) >= bs.Length) Then
+            If (pos < 0) Or ((pos + idn4s.Length - 1) >= bs.Length) Then
                 pos = -1
                 FLAG_Found = False
                 Exit While
@@ -566,7 +568,7 @@ Public Class PatientRecord
             bs6(i2) = bs(pos + 9 + i2 - b7)
         Next
 
-        Encoding.GetEncoding(50220).GetString(bs6)
+        GAZOU_TYPE = Encoding.GetEncoding(50220).GetString(bs6)
 
         k = 0
 
@@ -576,7 +578,7 @@ Public Class PatientRecord
 
             pos = Array.IndexOf(bs, idn4s(0), k)
 
-            If (pos < 0) Or ((k + idn4s.Length - 1) >= bs.Length) Then
+            If (pos < 0) Or ((pos + idn4s.Length - 1) >= bs.Length) Then
 
                 pos = -1
                 FLAG_Found = False
@@ -615,7 +617,7 @@ Public Class PatientRecord
             bs6(i2) = bs(pos + 9 + i2 - b8)
         Next
 
-        System.Text.Encoding.GetEncoding(50220).GetString(bs6)
+        Manufacture = System.Text.Encoding.GetEncoding(50220).GetString(bs6)
 
         k = 0
 
@@ -627,7 +629,7 @@ Public Class PatientRecord
                 pos = Array.IndexOf(bs, idn4s(0), k)
 
 
-                If (pos < 0) Or ((k + idn4s.Length - 1) >= bs.Length) Then
+                If (pos < 0) Or ((pos + idn4s.Length - 1) >= bs.Length) Then
                     pos = -1
                     FLAG_Found = False
                     Exit While
@@ -693,7 +695,7 @@ Public Class PatientRecord
         While True
             pos = Array.IndexOf(bs, idn4s(0), k)
 
-            If (pos < 0) Or ((k + idn4s.Length - 1) >= bs.Length) Then
+            If (pos < 0) Or ((pos + idn4s.Length - 1) >= bs.Length) Then
 
                 pos = -1
                 FLAG_Found = False
@@ -820,7 +822,7 @@ Public Class PatientRecord
 
             NAME = ret_SISETUMEI.Substring(ao, num15 - ao - 1)
             YOMIGANA = ret_SISETUMEI.Substring(0, ao - 1)
-            YOMIGANA = YOMIGANA.Replace("", "")
+            YOMIGANA = Replace(YOMIGANA, "", "")
             YOMIGANA = YOMIGANA.Replace("^", "!")
 
 
@@ -829,12 +831,12 @@ Public Class PatientRecord
             NAME = ret_SISETUMEI.Substring(ao, ap - ao - 1)
 
             YOMIGANA = ret_SISETUMEI.Substring(ap, num15 - ap - 1)
-            YOMIGANA = YOMIGANA.Replace("", "")
+            YOMIGANA = Replace(YOMIGANA, "", "")
             YOMIGANA = YOMIGANA.Replace("^", "!")
 
         End If
         NAME = NAME.Replace("^", "!")
-        NAME = NAME.Replace("", "")
+        NAME = Replace(NAME, "", "")
 
 
         If (NAME = Nothing) AndAlso (YOMIGANA <> Nothing) Then
@@ -849,7 +851,7 @@ Public Class PatientRecord
             pos = Array.IndexOf(bs, idn4s(0), k)
 
 
-            If (pos < 0) Or ((k + idn4s.Length - 1) >= bs.Length) Then
+            If (pos < 0) Or ((pos + idn4s.Length - 1) >= bs.Length) Then
                 pos = -1
                 FLAG_Found = False
                 Exit While
@@ -905,7 +907,7 @@ Public Class PatientRecord
 
         ret_ID = ret_ID.Replace("!", "")
         ret_ID = ret_ID.Replace(Chr(&HB), "")
-        ret_ID = Mid(ret_ID, 1, InStr(ret_ID, Chr(&H1)) - 1)
+        ret_ID = Mid(ret_ID, 1, InStr(ret_ID & Chr(&H1), Chr(&H1)) - 1)
 
         ID = ret_ID
 
@@ -915,7 +917,7 @@ Public Class PatientRecord
             While True
                 pos = Array.IndexOf(bs, idn4s(0), k)
 
-                If (pos < 0) Or ((k + idn4s.Length - 1) >= bs.Length) Then
+                If (pos < 0) Or ((pos + idn4s.Length - 1) >= bs.Length) Then
                     pos = -1
                     FLAG_Found = False
                     Exit While
@@ -993,7 +995,7 @@ Public Class PatientRecord
         While True 'C//5生年月日
             pos = Array.IndexOf(bs, idn4s(0), k)
 
-            If (pos < 0) Or ((k + idn4s.Length - 1) >= bs.Length) Then
+            If (pos < 0) Or ((pos + idn4s.Length - 1) >= bs.Length) Then
                 pos = -1
                 FLAG_Found = False
                 Exit While
@@ -1047,7 +1049,7 @@ Public Class PatientRecord
         tex1 = Encoding.GetEncoding(50220).GetString(bs3)
 
         Try
-            Birth_day = Date.Parse(Format(CInt(tex1)))
+            Birth_day = Date.ParseExact(Format(CInt(tex1)), "yyyyMMdd", _culture)
             Birth_day_str = CStr(ut.JIKAN_KEIKA_PH3(tex1, 1))
 
         Catch ex2 As Exception
@@ -1057,7 +1059,7 @@ Public Class PatientRecord
 
                 pos = Array.IndexOf(bs, idn4s(0), k)
 
-                If (pos < 0) Or ((k + idn4s.Length - 1) >= bs.Length) Then
+                If (pos < 0) Or ((pos + idn4s.Length - 1) >= bs.Length) Then
                     pos = -1
                     FLAG_Found = False
                     Exit While
@@ -1106,7 +1108,7 @@ Public Class PatientRecord
             Birth_day_str = CStr(ut.JIKAN_KEIKA_PH3(tex1, 1))
 
             Try
-                Birth_day = Date.Parse(Format(CInt(tex1)))
+                Birth_day = Date.ParseExact(Format(CInt(tex1)), "yyyyMMdd", _culture)
             Catch ex3 As Exception
 
             End Try
@@ -1121,7 +1123,7 @@ Public Class PatientRecord
         While True
             pos = Array.IndexOf(bs, idn4s(0), k)
 
-            If (pos < 0) Or ((k + idn4s.Length - 1) >= bs.Length) Then
+            If (pos < 0) Or ((pos + idn4s.Length - 1) >= bs.Length) Then
                 pos = -1
                 FLAG_Found = False
                 Exit While
@@ -1180,7 +1182,7 @@ Public Class PatientRecord
         While True
             pos = Array.IndexOf(bs, idn4s(0), k)
 
-            If (pos < 0) Or ((k + idn4s.Length - 1) >= bs.Length) Then
+            If (pos < 0) Or ((pos + idn4s.Length - 1) >= bs.Length) Then
                 pos = -1
                 FLAG_Found = False
                 Exit While
@@ -1257,6 +1259,35 @@ Public Class PatientRecord
         End Try
 
         idn4s = New Byte(3) {&H18, &H0, &H15, &H0}
+
+        While True
+            pos = Array.IndexOf(bs, idn4s(0), k)
+
+            If (pos < 0) Or ((pos + idn4s.Length - 1) >= bs.Length) Then
+                pos = -1
+                FLAG_Found = False
+                Exit While
+            End If
+
+            FLAG_Found = True
+            Sstart = idn4s.Length - 1
+
+            i = 1
+            While i <= Sstart
+                If bs(pos + i) <> idn4s(i) Then
+                    FLAG_Found = False
+                    Exit While
+                End If
+                i += 1
+            End While
+
+            If FLAG_Found Then
+                Exit While
+            End If
+
+            k = pos + 1
+
+        End While
 
         If ((bs((pos + 4)) = &H43) And (bs((pos + 5)) = &H53)) Then
             Readstart2 = 6
