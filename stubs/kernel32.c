@@ -2,7 +2,7 @@
    (Declare Sub Sleep Lib "kernel32"). Built into libkernel32.so beside the program. */
 #include <unistd.h>
 
-void Sleep(long long milliseconds)
+void Sleep(unsigned int milliseconds)
 {
     usleep(milliseconds * 1000);
 }

@@ -60,6 +60,12 @@ Public Class TransferTests
 
         Assert.Equal(config.RCD_OK, result("RESULT_CD"))
         Assert.Equal(File.ReadAllBytes(uploader.UpLordFileName), File.ReadAllBytes(Path.Combine(Local.Home, name & ".dat")))
+
+        ' An archive holding CR LF bytes, which a text-mode transfer would change.
+        File.WriteAllBytes(uploader.UpLordFileName, {80, 75, 13, 10, 3, 4, 13, 10})
+        uploader.File_Syurui = "*.zip"
+        Assert.Equal(config.RCD_OK, uploader.RunUpload()("RESULT_CD"))
+        Assert.Equal(File.ReadAllBytes(uploader.UpLordFileName), File.ReadAllBytes(Path.Combine(Local.Home, name & ".dat")))
     End Sub
 
     <Fact>
@@ -68,7 +74,9 @@ Public Class TransferTests
             .UpLordFileName = Local.NewFile(folder, name & ".dat", 10),
             .UpLordURI = "ftp://127.0.0.1:" & Local.ClosedPort & "/" & name & ".dat"}
 
-        Assert.Equal({"ログ出力を行ってください:"}, Local.Answer(Sub() uploader.RunUpload()))
+        Dim result As Hashtable = Nothing
+        Assert.Equal({"ログ出力を行ってください:"}, Local.Answer(Sub() result = uploader.RunUpload()))
+        Assert.Equal(config.RCD_NG, result("RESULT_CD"))
 
         Dim log As String = File.ReadAllText(Path.Combine(config.Log_OutputDir_Path, Format(Now, "yyyyMMdd") & "_Error_Log.txt"))
         Assert.Contains("メソッド名称:RunUpload;例外:System.Net.WebException", log)
@@ -94,6 +102,9 @@ Public Class TransferTests
         downloader.DownloadFile()
 
         Assert.Equal(File.ReadAllBytes(remote), File.ReadAllBytes(downloader.DownloadFilePath))
+
+        downloader.DownloadFilePath = Path.Combine(folder, "missing", name & ".dat")
+        Assert.Throws(Of DirectoryNotFoundException)(AddressOf downloader.DownloadFile)
     End Sub
 
 End Class

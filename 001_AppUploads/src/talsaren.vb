@@ -112,7 +112,7 @@ Public Class FileUploader
                     ftpReqDir.KeepAlive = True
                 End If
                 If File_Syurui = "*.zip" Then
-                    ftpReqDir.UseBinary = False
+                    ftpReqDir.UseBinary = True
                 Else
                     ftpReqDir.UseBinary = True
                 End If
@@ -120,18 +120,16 @@ Public Class FileUploader
                 ftpReqDir.Timeout = 60 * 60 * 1000 'タイムアウト(1時間)
 
                 'FTP通信でファイルアップロード
-                Dim stm As Stream = ftpReqDir.GetRequestStream()
-                Dim fs As New FileStream(UpLordFileName, FileMode.Open, FileAccess.Read)
-                Dim buffer(fs.Length) As Byte
-                Do
-                    Dim readSize As Integer = fs.Read(buffer, 0, buffer.Length)
-                    If readSize = 0 Then
-                        Exit Do
-                    End If
-                    stm.Write(buffer, 0, readSize)
-                Loop
-                fs.Close()
-                stm.Close()
+                Using stm As Stream = ftpReqDir.GetRequestStream(), fs As New FileStream(UpLordFileName, FileMode.Open, FileAccess.Read)
+                    Dim buffer(fs.Length) As Byte
+                    Do
+                        Dim readSize As Integer = fs.Read(buffer, 0, buffer.Length)
+                        If readSize = 0 Then
+                            Exit Do
+                        End If
+                        stm.Write(buffer, 0, readSize)
+                    Loop
+                End Using
 
                 Dim ftpRes As FtpWebResponse = CType(ftpReqDir.GetResponse(), FtpWebResponse)
                 Console.WriteLine("ステータスコード:{0}, ステータスメッセージ:{1}", ftpRes.StatusCode, ftpRes.StatusDescription)
@@ -159,7 +157,7 @@ Public Class FileUploader
                     No_Ftp_File = True
                 End If
 
-                If i > 5 Then
+                If i > 5 And No_Ftp_File = False Then
                     ハッシ返す("RESULT_CD") = St.RCD_NG
                     ハッシ返す("MESSAGE_STR") = ""
                     ハッシ返す("KEY_FIELD_STR") = ""
@@ -173,6 +171,7 @@ Public Class FileUploader
 
         Catch ex As Exception
 
+            ハッシ返す("RESULT_CD") = St.RCD_NG
             変返す.WriteLog("処理ID:" & Me.GetType().ToString() + ";メソッド名称:" & System.Reflection.MethodBase.GetCurrentMethod().Name & ";例外:" & ex.ToString())
             MessageBox.Show("ログ出力を行ってください:")
 
@@ -236,7 +235,7 @@ Public Class FileDownloader
     Private cLast_Hantei As Boolean
     Private cFile_Syurui As String
 
-    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Long)
+    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
 
     Public Property DownloadFileUri() As String
         Get
@@ -361,23 +360,20 @@ Public Class FileDownloader
             ftpReq3.Timeout = 60 * 60 * 1000 'ダウンロード用★　タイムアウト(1時間)
 
             'ftpに接続→ファイルダウンロード
-            Dim ftpRes3 As FtpWebResponse = CType(ftpReq3.GetResponse(), FtpWebResponse)
-            Dim stmDown As System.IO.Stream = ftpRes3.GetResponseStream()
-            Dim fsDown As New FileStream(strDirFilePath, FileMode.Create, FileAccess.Write)
+            Using ftpRes3 As FtpWebResponse = CType(ftpReq3.GetResponse(), FtpWebResponse), stmDown As System.IO.Stream = ftpRes3.GetResponseStream(), fsDown As New FileStream(strDirFilePath, FileMode.Create, FileAccess.Write)
 
-            Dim buffer2(fsDown.Length) As Byte
-            Do
-                Dim readSize As Integer = stmDown.Read(buffer2, 0, buffer2.Length)
-                If readSize = 0 Then
-                    Exit Do
-                End If
-                fsDown.Write(buffer2, 0, readSize)
-            Loop
-            fsDown.Close()
-            stmDown.Close()
-            ftpRes3.Close()
+                Dim buffer2(fsDown.Length) As Byte
+                Do
+                    Dim readSize As Integer = stmDown.Read(buffer2, 0, buffer2.Length)
+                    If readSize = 0 Then
+                        Exit Do
+                    End If
+                    fsDown.Write(buffer2, 0, readSize)
+                Loop
+            End Using
         Catch ex As Exception
             '接続時にエラー
+            Throw
         End Try
 
 
