@@ -1,3 +1,5 @@
+Imports Renci.SshNet.Common
+
 Public Class TransferTests
 
     Private ReadOnly config As AppConfig = AppConfig.GetInstance()
@@ -19,10 +21,15 @@ Public Class TransferTests
     End Sub
 
     <Fact>
-    Public Sub UploadFileWithRetry_fails_for_a_too_small_file_and_when_the_server_is_down()
+    Public Sub UploadFileWithRetry_fails_for_a_too_small_file_a_refused_write_and_when_the_server_is_down()
         Dim small As Hashtable = New SftpTransfer().UploadFileWithRetry(Local.NewFile(folder, name & ".dat", 99))
         Assert.Equal(config.RCD_NG, small(Local.ResultKey))
         Assert.Equal("ファイル転送時にエラーが発生しました(ファイルサイズ異常)😫", small(config.FILE_KEY))
+
+        ' The server keeps an older copy that the login may not overwrite.
+        Local.NewFile(Local.Home, name & "-old.dat", 200)
+        Dim refused As Hashtable = New SftpTransfer().UploadFileWithRetry(Local.NewFile(folder, name & "-old.dat", 300))
+        Assert.Equal(config.RCD_NG, refused(Local.ResultKey))
 
         Local.StopSftp()
         Dim down As Hashtable = New SftpTransfer().UploadFileWithRetry(Local.NewFile(folder, name & "-down.dat", 200))
@@ -38,6 +45,18 @@ Public Class TransferTests
 
         Dim uploaded As String = Directory.GetFiles(Local.Home, "20261215^" & name & "^*").Single()
         Assert.Equal(IO.File.ReadAllBytes(file), IO.File.ReadAllBytes(uploaded))
+    End Sub
+
+    <Fact>
+    Public Sub Sftp_uploads_and_reads_give_up_when_the_server_is_down()
+        Local.Settings.USER_Tel_No = name
+        Local.StopSftp()
+        Dim sftp As New SftpTransfer()
+
+        Assert.False(sftp.UploadFileWithTimestampName(Local.NewFile(folder, "report.pdf", 10), "20261215", name))
+        Assert.Throws(Of SshConnectionException)(Function() sftp.ReadMatchingFileText())
+        Assert.Throws(Of SshConnectionException)(Function() sftp.ReadMatchingFileTextLogged())
+        Assert.Throws(Of SshConnectionException)(Function() sftp.DownloadPdfFiles("secret"))
     End Sub
 
     <Fact>

@@ -55,9 +55,9 @@ Partial Public Class SftpTransfer
                 L.WriteLog(ex.ToString)
                 If CType(Connect(), Hashtable).Item("qšɥ") = SS.RCD_NG Then
                     System.Threading.Thread.Sleep(1000)
-                    retryCount = retryCount + 1
-                    Continue While
                 End If
+                retryCount = retryCount + 1
+                Continue While
             End Try
             uploaded = True
             Console.WriteLine("SFTPアップロード完了")
@@ -212,7 +212,10 @@ Partial Public Class SftpTransfer
                                         Application.DoEvents()
 
                                     End While
+                                    SS.sftpClient.EndDownloadFile(hoge)
 
+                                Else
+                                    Throw New Exception("ローカルファイル書き込みチェックエラー")
                                 End If
 
                             End Using
@@ -249,7 +252,7 @@ Partial Public Class SftpTransfer
 
                                     Dim kensaDate As DateTime = dr.Item("撪干柧敃")
                                     Dim kenshasha As String = If(IsDBNull(dr.Item("KŅ")), Nothing, dr.Item("KŅ"))
-                                    Dim pdfFilename As String = SS.NoboriPdfDirPath & "]" & Format(kensaDate, "yyyyMMdd") & "^" & kenshasha & "^" & Format(Now(), "yyyyMMddhhmmss") & "*ųɦͧ"
+                                    Dim pdfFilename As String = SS.NoboriPdfDirPath & "]" & Format(kensaDate, "yyyyMMdd") & "^" & kenshasha & "^" & Format(Now(), "yyyyMMddHHmmss") & "*ųɦͧ"
                                     System.IO.File.Copy(localFile, pdfFilename)
 
                                 End If
@@ -278,6 +281,7 @@ Partial Public Class SftpTransfer
 
                     Continue While
                 End If
+                Throw
             End Try
             downloaded = True
 
@@ -290,11 +294,16 @@ Partial Public Class SftpTransfer
     ' 日時付きファイル名でアップロード
     Public Function UploadFileWithTimestampName(ByVal localFilePath As String, ByVal kensaDate As String, ByVal kenshasha As String) As Object
 
-        Dim uploadFileName As String = kensaDate & "^" & kenshasha & "^" & Format(Now(), "yyyyMMddhhmmss") & "*ųɦͧ"
+        Dim uploadFileName As String = kensaDate & "^" & kenshasha & "^" & Format(Now(), "yyyyMMddHHmmss") & "*ųɦͧ"
 
         Dim uploaded As Boolean = False
 
+        Dim retryCount As Integer = 0
+
         While (uploaded = False)
+            If retryCount >= 5 Then
+                Return False
+            End If
             Try
 
                 Using ms As FileStream = File.OpenRead(localFilePath)
@@ -306,6 +315,7 @@ Partial Public Class SftpTransfer
                 Console.WriteLine("アップロード時の例外が発生しました")
                 Connect()
                 System.Threading.Thread.Sleep(1000)
+                retryCount = retryCount + 1
                 Continue While
             End Try
             uploaded = True
@@ -318,6 +328,8 @@ Partial Public Class SftpTransfer
 
     ' サーバ上のファイル読み込み
     Public Function ReadMatchingFileText() As Object
+
+        Dim errorCount As Integer = 0
 
         Dim retFilename As String = Nothing
 
@@ -339,7 +351,11 @@ Partial Public Class SftpTransfer
                 Console.WriteLine("ダウンロード時の例外が発生しました")
                 Connect()
                 System.Threading.Thread.Sleep(1000)
-                Continue While
+                errorCount = errorCount + 1
+                If errorCount < 10 Then
+                    Continue While
+                End If
+                Throw
             End Try
             downloaded = True
             Console.WriteLine("SFTPダウンロード完了")
@@ -351,6 +367,8 @@ Partial Public Class SftpTransfer
 
     ' サーバ上のファイル読み込み
     Public Function ReadMatchingFileTextLogged() As Object
+
+        Dim errorCount As Integer = 0
 
         Dim retFilename As String = Nothing
 
@@ -372,7 +390,11 @@ Partial Public Class SftpTransfer
                 Console.WriteLine("选仦摄悠禞㖫㛫㟽")
                 Connect()
                 System.Threading.Thread.Sleep(1000)
-                Continue While
+                errorCount = errorCount + 1
+                If errorCount < 10 Then
+                    Continue While
+                End If
+                Throw
             End Try
             downloaded = True
             Console.WriteLine("SFTPダウンロード完了")
