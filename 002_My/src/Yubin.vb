@@ -9,7 +9,7 @@ Public Class Yubin
     Dim pcode(130000) As String
     ''' <summary>
     ''' All seven arrays share one index, so file row i lands at index i in each. Bounds 0 to 130000
-    ''' hold 130001 rows.
+    ''' hold 130001 rows; LoadCSVFile enlarges them for a longer file.
     ''' </summary>
     Dim kana1(130000) As String
     Dim kana2(130000) As String
@@ -32,6 +32,7 @@ Public Class Yubin
         ' Only the path is kept; nothing is read until LoadCSVFile runs, so call it before setting
         ' PostalCode.
         csvfile = csvfilePath
+        InitializeComponent()
     End Sub
 
     Public Property PostalCode() As String
@@ -51,7 +52,7 @@ Public Class Yubin
             paddress1 = Nothing
             paddress2 = Nothing
             paddress3 = Nothing
-            For i = 0 To 130000
+            For i = 0 To UBound(pcode)
                 ' 郵便番号一致したら読込
                 If code = pcode(i) Then
                     paddrkana1 = kana1(i)
@@ -113,31 +114,40 @@ Public Class Yubin
         'ファイルを読み込みモードで開く
         tfp = New FileIO.TextFieldParser(csvfile, _
             System.Text.Encoding.GetEncoding("shift-jis"))
-        tfp.TextFieldType = FileIO.FieldType.Delimited
-        With tfp
-            'フィールドが,で区切られている　ここのみ修正必要
-            .SetDelimiters(",")
+        Try
+            tfp.TextFieldType = FileIO.FieldType.Delimited
+            With tfp
+                'フィールドが,で区切られている　ここのみ修正必要
+                .SetDelimiters(",")
 
-            Dim count As Integer
+                Dim count As Integer
 
-            count = 0
+                count = 0
 
-            Dim str() As String
-            While Not tfp.EndOfData
-                'カンマで区切って読み込む
-                str = tfp.ReadFields
-                '各データを配列に格納
-                pcode(count) = str(0)
-                kana1(count) = str(1)
-                kana2(count) = str(2)
-                kana3(count) = str(3)
-                addr1(count) = str(4)
-                addr2(count) = str(5)
-                addr3(count) = str(6)
-                count = count + 1
-            End While
-        End With
-        tfp.Close()
+                Dim str() As String
+                While Not tfp.EndOfData
+                    'カンマで区切って読み込む
+                    str = tfp.ReadFields
+                    If str.Length < 7 Then
+                        Continue While
+                    End If
+                    If count > UBound(pcode) Then
+                        ReDim Preserve pcode(count * 2), kana1(count * 2), kana2(count * 2), kana3(count * 2), addr1(count * 2), addr2(count * 2), addr3(count * 2)
+                    End If
+                    '各データを配列に格納
+                    pcode(count) = str(0)
+                    kana1(count) = str(1)
+                    kana2(count) = str(2)
+                    kana3(count) = str(3)
+                    addr1(count) = str(4)
+                    addr2(count) = str(5)
+                    addr3(count) = str(6)
+                    count = count + 1
+                End While
+            End With
+        Finally
+            tfp.Close()
+        End Try
         Return True
     End Function
 End Class
