@@ -62,7 +62,7 @@ Public Class FileUploader
 
     Public Function RunUpload() As Object
 
-        Dim 変返す As New Logger
+        Dim ログ As New Logger
 
         Dim ハッシ返す As New Hashtable
 
@@ -111,11 +111,7 @@ Public Class FileUploader
                 Else
                     ftpReqDir.KeepAlive = True
                 End If
-                If File_Syurui = "*.zip" Then
-                    ftpReqDir.UseBinary = True
-                Else
-                    ftpReqDir.UseBinary = True
-                End If
+                ftpReqDir.UseBinary = True
                 ftpReqDir.UsePassive = True
                 ftpReqDir.Timeout = 60 * 60 * 1000 'タイムアウト(1時間)
 
@@ -136,8 +132,6 @@ Public Class FileUploader
                 ftpRes.Close()
 
                 '再度ファイルのサイズを調べ正常にアップロードされたか確認
-                Dim uriFile As New Uri(UpLordURI)
-                Dim strFileName As String = UpLordFileName  '' アップロードするファイル名
                 Dim ftpReq As FtpWebRequest = CType(FtpWebRequest.Create(uriDir), FtpWebRequest)
                 ftpReq.Credentials = New NetworkCredential(Form1.Server_userID, Form1.Server_UserPassword)
                 ftpReq.Method = WebRequestMethods.Ftp.GetFileSize
@@ -172,7 +166,7 @@ Public Class FileUploader
         Catch ex As Exception
 
             ハッシ返す("RESULT_CD") = St.RCD_NG
-            変返す.WriteLog("処理ID:" & Me.GetType().ToString() + ";メソッド名称:" & System.Reflection.MethodBase.GetCurrentMethod().Name & ";例外:" & ex.ToString())
+            ログ.WriteLog("処理ID:" & Me.GetType().ToString() + ";メソッド名称:" & System.Reflection.MethodBase.GetCurrentMethod().Name & ";例外:" & ex.ToString())
             MessageBox.Show("ログ出力を行ってください:")
 
         End Try
@@ -202,16 +196,14 @@ Public Class Logger
         '存在しない場合は作成する
         Dim bExist As Boolean = System.IO.Directory.Exists(st.Log_OutputDir_Path)
 
-        While bExist = False
+        If bExist = False Then
 
             Directory.CreateDirectory(st.Log_OutputDir_Path)
 
-            Exit While
-
-        End While
+        End If
 
         ''◆ログファイルパスの作成
-        Dim LogFilePath As String = st.Log_OutputDir_Path & "\" & Format(Now(), "yyyyMMdd").ToString() & "_Error_Log.txt"
+        Dim LogFilePath As String = st.Log_OutputDir_Path & "\" & Format(Now(), "yyyyMMdd") & "_Error_Log.txt"
 
         ''◆ログファイルへ書込み
         Dim sw As New System.IO.StreamWriter(LogFilePath, True, System.Text.Encoding.Default)
@@ -343,7 +335,6 @@ Public Class FileDownloader
         Try
             'ftp接続
             Dim uriFile3 As New Uri(DownloadFileUri)  '' ダウンロードファイルのパス
-            Dim strDirFilePath As String = DownloadFilePath
 
 
             Dim ftpReq3 As FtpWebRequest = CType(FtpWebRequest.Create(uriFile3), FtpWebRequest)
@@ -360,7 +351,7 @@ Public Class FileDownloader
             ftpReq3.Timeout = 60 * 60 * 1000 'ダウンロード用★　タイムアウト(1時間)
 
             'ftpに接続→ファイルダウンロード
-            Using ftpRes3 As FtpWebResponse = CType(ftpReq3.GetResponse(), FtpWebResponse), stmDown As System.IO.Stream = ftpRes3.GetResponseStream(), fsDown As New FileStream(strDirFilePath, FileMode.Create, FileAccess.Write)
+            Using ftpRes3 As FtpWebResponse = CType(ftpReq3.GetResponse(), FtpWebResponse), stmDown As System.IO.Stream = ftpRes3.GetResponseStream(), fsDown As New FileStream(DownloadFilePath, FileMode.Create, FileAccess.Write)
 
                 Dim buffer2(fsDown.Length) As Byte
                 Do
