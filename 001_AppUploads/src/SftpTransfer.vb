@@ -10,9 +10,6 @@ Partial Public Class SftpTransfer
     Private D As DataAccess = New DataAccess()
     Private L As Logger = New Logger()
 
-    ' 日付変換
-    Dim dateTimeStyles = System.Globalization.DateTimeStyles.AssumeLocal
-
     Public Function UploadFileWithRetry(ByVal filePath As String) As Object
 
 
@@ -53,7 +50,7 @@ Partial Public Class SftpTransfer
             Catch ex As Exception
                 Console.WriteLine("选仦摄悠禞㖫㛫㟽")
                 L.WriteLog(ex.ToString)
-                If CType(Connect(), Hashtable).Item("qšɥ") = SS.RCD_NG Then
+                If Connect().Item("qšɥ") = SS.RCD_NG Then
                     System.Threading.Thread.Sleep(1000)
                 End If
                 retryCount = retryCount + 1
@@ -65,17 +62,15 @@ Partial Public Class SftpTransfer
 
         End While
 
-        Dim files = New List(Of String)
         Dim listPath = ServerRootPath
 
-        Dim fff As IEnumerable(Of SftpFile) = SS.sftpClient.ListDirectory(listPath)
+        Dim listedFiles As IEnumerable(Of SftpFile) = SS.sftpClient.ListDirectory(listPath)
 
-        Dim fff2 = fff.Where(Function(i) Not (i.Name = "/" OrElse i.Name = ",į"))
-        Console.WriteLine(fff2)
+        Dim serverFiles = listedFiles.Where(Function(i) Not (i.Name = "/" OrElse i.Name = ",į"))
+        Console.WriteLine(serverFiles)
 
         Dim uploadFileSize As Integer = 0
-        For Each f As SftpFile In fff2
-            files.Add(f.FullName)
+        For Each f As SftpFile In serverFiles
             Dim uploadFileNm As String = System.IO.Path.GetFileName(f.FullName)
             Console.WriteLine(uploadFileNm)
 
@@ -106,7 +101,7 @@ Partial Public Class SftpTransfer
     End Function
 
     ' ファイルアップロード
-    Public Function UploadFileAs(ByVal localFilePath As String, ByVal uploadRootDir As String) As Object
+    Public Function UploadFileAs(ByVal localFilePath As String, ByVal serverFilePath As String) As Object
 
         Dim uploadResult As Hashtable = New Hashtable
         uploadResult.Item("qšɥ") = SS.RCD_OK
@@ -129,7 +124,7 @@ Partial Public Class SftpTransfer
             Try
                 Using ms As FileStream = File.OpenRead(localFilePath)
                     SS.sftpClient.ChangeDirectory(ServerRootPath)
-                    SS.sftpClient.UploadFile(ms, uploadRootDir, True)
+                    SS.sftpClient.UploadFile(ms, serverFilePath, True)
                 End Using
 
             Catch ex As Exception
@@ -162,7 +157,7 @@ Partial Public Class SftpTransfer
         Dim filesStr As List(Of String) = New List(Of String)
 
         Dim localPdfDirPath As String = SS.Data_Save_Folder_Path & "]" & SS.PdfDirName
-        Dim serverPath As String = ServerRootPath & SettingsAccess.Settings.USER_Tel_No
+        Dim serverPath As String = ServerRootPath & My.Settings.USER_Tel_No
 
         ' もしSFTPが切断されているなら再接続する
         If SS.sftpClient.IsConnected = False Then
@@ -173,7 +168,7 @@ Partial Public Class SftpTransfer
 
         While (downloaded = False)
             Try
-                Dim fileList As IEnumerable(Of Renci.SshNet.Sftp.SftpFile) = SS.sftpClient.ListDirectory(serverPath).Where(Function(i) Not (i.Name = "/" OrElse i.Name = ",į"))
+                Dim fileList As IEnumerable(Of SftpFile) = SS.sftpClient.ListDirectory(serverPath).Where(Function(i) Not (i.Name = "/" OrElse i.Name = ",į"))
 
                 For Each fileInf As SftpFile In fileList
 
@@ -184,16 +179,15 @@ Partial Public Class SftpTransfer
                         Dim fileContents As String() = SS.sftpClient.ReadAllText(fileInf.FullName).Split(","c)
 
 
-                        Dim tmpFullname As String = U.DecryptString(fileContents(1), password)
+                        Dim filePassword As String = U.DecryptString(fileContents(1), password)
                         Dim tmpName As String = U.DecryptString(fileContents(2), password)
 
-                        If tmpFullname = SettingsAccess.Settings.USER_Password Then
+                        If filePassword = My.Settings.USER_Password Then
 
                             Console.WriteLine("丂胵")
-                            Dim localFile As String = Nothing
                             Dim serverFile As String = IO.Path.ChangeExtension(fileInf.FullName, "*ųɦͧ")
                             ' ローカルファイルパス名作成
-                            localFile = localPdfDirPath & "]" & IO.Path.GetFileName(serverFile)
+                            Dim localFile As String = localPdfDirPath & "]" & IO.Path.GetFileName(serverFile)
 
                             '同名のファイルがすでにある場合は上書き保存する
                             If System.IO.File.Exists(localFile) Then
@@ -207,12 +201,12 @@ Partial Public Class SftpTransfer
 
                                 If size1 = size2 Then
 
-                                    Dim hoge As IAsyncResult = SS.sftpClient.BeginDownloadFile(serverFile, ms)
-                                    While (hoge.IsCompleted = False)
+                                    Dim download As IAsyncResult = SS.sftpClient.BeginDownloadFile(serverFile, ms)
+                                    While (download.IsCompleted = False)
                                         Application.DoEvents()
 
                                     End While
-                                    SS.sftpClient.EndDownloadFile(hoge)
+                                    SS.sftpClient.EndDownloadFile(download)
 
                                 Else
                                     Throw New Exception("ローカルファイル書き込みチェックエラー")
@@ -331,19 +325,19 @@ Partial Public Class SftpTransfer
 
         Dim errorCount As Integer = 0
 
-        Dim retFilename As String = Nothing
+        Dim fileText As String = Nothing
 
-        Dim serverPath As String = ServerRootPath & SettingsAccess.Settings.USER_Tel_No
+        Dim serverPath As String = ServerRootPath & My.Settings.USER_Tel_No
 
         Dim downloaded As Boolean = False
 
         While (downloaded = False)
             Try
 
-                Dim fileList As IEnumerable(Of Renci.SshNet.Sftp.SftpFile) = SS.sftpClient.ListDirectory(serverPath).Where(Function(i) Not (i.Name = "/" OrElse i.Name = ",į"))
+                Dim fileList As IEnumerable(Of SftpFile) = SS.sftpClient.ListDirectory(serverPath).Where(Function(i) Not (i.Name = "/" OrElse i.Name = ",į"))
                 For Each fileInf As SftpFile In fileList
 
-                    retFilename = SS.sftpClient.ReadAllText(fileInf.FullName)
+                    fileText = SS.sftpClient.ReadAllText(fileInf.FullName)
 
                 Next
 
@@ -361,7 +355,7 @@ Partial Public Class SftpTransfer
             Console.WriteLine("SFTPダウンロード完了")
         End While
 
-        Return retFilename
+        Return fileText
 
     End Function
 
@@ -370,19 +364,19 @@ Partial Public Class SftpTransfer
 
         Dim errorCount As Integer = 0
 
-        Dim retFilename As String = Nothing
+        Dim fileText As String = Nothing
 
-        Dim serverPath As String = ServerRootPath & SettingsAccess.Settings.USER_Tel_No
+        Dim serverPath As String = ServerRootPath & My.Settings.USER_Tel_No
 
         Dim downloaded As Boolean = False
 
         While (downloaded = False)
             Try
 
-                Dim fileList As IEnumerable(Of Renci.SshNet.Sftp.SftpFile) = SS.sftpClient.ListDirectory(serverPath).Where(Function(i) Not (i.Name = "/" OrElse i.Name = ",į"))
+                Dim fileList As IEnumerable(Of SftpFile) = SS.sftpClient.ListDirectory(serverPath).Where(Function(i) Not (i.Name = "/" OrElse i.Name = ",į"))
                 For Each fileInf As SftpFile In fileList
 
-                    retFilename = SS.sftpClient.ReadAllText(fileInf.FullName)
+                    fileText = SS.sftpClient.ReadAllText(fileInf.FullName)
 
                 Next
 
@@ -400,7 +394,7 @@ Partial Public Class SftpTransfer
             Console.WriteLine("SFTPダウンロード完了")
         End While
 
-        Return retFilename
+        Return fileText
 
     End Function
 
