@@ -5,7 +5,7 @@ Imports System.Management
 Public Class UserInfoForm
     Dim E2c As New Crypto
     Dim Upp_Down As New SftpTransfer
-    Dim File_path As AppConfig = AppConfig.GetInstance()
+    Dim config As AppConfig = AppConfig.GetInstance()
     Dim kensaku_base As CompletionHandler = New CompletionHandler()
 
     Private Sub OK_Button_Click(sender As Object, e As EventArgs) Handles OK_Button.Click
@@ -70,7 +70,7 @@ Public Class UserInfoForm
         bumpu = E2c.Auto_E2008v2(bumpu, My.Forms.Form1.pass)
 
         Dim utf8Encoding As New System.Text.UTF8Encoding(True, True)
-        Dim writer As StreamWriter = New StreamWriter(File_path.Data_Save_Folder_Path & "\Userdata.dat", False, utf8Encoding)
+        Dim writer As StreamWriter = New StreamWriter(config.Data_Save_Folder_Path & "\Userdata.dat", False, utf8Encoding)
 
         writer.Write(bumpu)
 
@@ -114,7 +114,7 @@ Public Class UserInfoForm
 
             Try
                 Dim ftpServerPath As String = "UserData/" + Mail_address + "-" + Date.Now.ToString("yyyyMMddHHmmss") + ".yuudata"
-                Dim utf8FtpPath As String = File_path.Data_Save_Folder_Path & "\Userdata.dat"
+                Dim userDataPath As String = config.Data_Save_Folder_Path & "\Userdata.dat"
                 Dim request As FtpWebRequest = DirectCast(WebRequest.Create(New Uri(My.Forms.Form1.Server_Adress & "/" & ftpServerPath)), FtpWebRequest)
                 request.Credentials = New NetworkCredential(My.Forms.Form1.Server_userID, My.Forms.Form1.Server_UserPassword) 'ユーザーID, パスワード設定
                 request.Method = WebRequestMethods.Ftp.UploadFile
@@ -125,7 +125,7 @@ Public Class UserInfoForm
                 '送信
                 Dim requestStream As Stream = request.GetRequestStream()
                 '送信元
-                Dim fileStream As FileStream = New FileStream(utf8FtpPath, FileMode.Open, FileAccess.Read)
+                Dim fileStream As FileStream = New FileStream(userDataPath, FileMode.Open, FileAccess.Read)
                 Dim buffer As Byte() = New Byte(1023) {}
                 Dim len As Integer
 
@@ -160,15 +160,15 @@ Public Class UserInfoForm
                 Dim kekka As New Hashtable
                 Try
                     Dim ftpServerPath As String = "UserData/" + Mail_address + "-" + Date.Now.ToString("yyyyMMddHHmmss") + ".yuudata"
-                    Dim utf8FtpPath As String = File_path.Data_Save_Folder_Path & "\Userdata.dat"
+                    Dim userDataPath As String = config.Data_Save_Folder_Path & "\Userdata.dat"
 
-                    kekka = Upp_Down.UploadFileAs(utf8FtpPath, ftpServerPath)
+                    kekka = Upp_Down.UploadFileAs(userDataPath, ftpServerPath)
 
                 Catch ex As Exception
 
                 End Try
-                If kekka("qšɥ") = File_path.RCD_NG Then
-                    MessageBox.Show(CType(kekka(File_path.MSG_KEY), String))
+                If kekka("qšɥ") = config.RCD_NG Then
+                    MessageBox.Show(CType(kekka(config.MSG_KEY), String))
                     Exit Sub
                 End If
             End If
