@@ -72,53 +72,49 @@ Public Class PatientRecord
         Dim Sstart As Integer
         Dim FLAG_Found As Boolean
         Dim idns() As Byte
-        Dim aaf As String
+        Dim lengthHex As String
         Dim idne() As Byte
         Dim Readstart2 As Byte
         Dim bs3() As Byte
-        Dim aaf2 As String
         Dim idn2s() As Byte
         Dim Readstart3 As Byte
         Dim bs4() As Byte
-        Dim aaf3 As String
         Dim bs5() As Byte
         Dim ElementLength As Integer
         Dim ElementSize As Integer
         Dim bs6() As Byte
-        Dim aah As String
         Dim idn3s() As Byte
         Dim bs14() As Byte
         Dim Readstart4 As Byte
         Dim Readstart5 As Byte
         Dim bs15() As Byte
-        Dim ret_SISETUMEI As String
+        Dim ret_NAME As String
         Dim ret_ID As String
+        Dim ret_SEX As String
         Dim ret_ID2 As String
-        Dim num8 As Byte
+        Dim idSize As Byte
         Dim bs30_1() As Byte
         Dim Readstart6 As Byte
         Dim Readstart7 As Byte
         Dim Readstart8 As Byte
-        Dim bs5_999 As String
         Dim ret_AGE As String
         Dim b5 As Byte
         Dim b6 As Byte
 
         Dim Readstart9 As Byte
         Dim Readstart10 As Byte
-        Dim tex1 As String
+        Dim birthDateText As String
 
         Dim b7 As Byte
         Dim b8 As Byte
-        Dim num15 As Integer
-        Dim num16 As Integer
+        Dim nameLength As Integer
+        Dim markPos As Integer
         Dim b9 As Byte
         Dim b10 As Byte
         Dim b11 As Byte
         Dim ao As Integer
         Dim ap As Integer
 
-        Dim century As String
 
 
         Try
@@ -192,11 +188,11 @@ Public Class PatientRecord
 
         End If
 
-        aaf = BitConverter.ToString(New Byte(0) {bs((pos + Readstart))})
+        lengthHex = BitConverter.ToString(New Byte(0) {bs((pos + Readstart))})
 
-        idne = New Byte(Val("&H0" & aaf)) {}
+        idne = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim n As Integer = Val("&H0" & aaf) - 1
+        Dim n As Integer = Val("&H0" & lengthHex) - 1
         i = 0
         While i <= n
             idne(i) = bs(pos + Readstart2 + i)
@@ -253,11 +249,11 @@ Public Class PatientRecord
         End While
         Console.Write((pos))
 
-        aaf2 = BitConverter.ToString(New Byte(0) {bs(pos + Readstart8 - b0)})
+        lengthHex = BitConverter.ToString(New Byte(0) {bs(pos + Readstart8 - b0)})
 
-        bs3 = New Byte(Val("&H0" & aaf2)) {}
+        bs3 = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim nnn2 As Integer = Val("&H0" & aaf2) - 1
+        Dim nnn2 As Integer = Val("&H0" & lengthHex) - 1
         For aas As Integer = 0 To nnn2
 
             bs3(aas) = bs(pos + 9 + aas - b0)
@@ -315,11 +311,11 @@ Public Class PatientRecord
 
         End If
 
-        aaf3 = BitConverter.ToString(New Byte(0) {bs((pos + Readstart3))})
+        lengthHex = BitConverter.ToString(New Byte(0) {bs((pos + Readstart3))})
 
-        bs4 = New Byte((Val("&H0" & aaf3))) {}
+        bs4 = New Byte((Val("&H0" & lengthHex))) {}
 
-        Dim a10 As Integer = (Val("&H0" & aaf3)) - 1
+        Dim a10 As Integer = (Val("&H0" & lengthHex)) - 1
 
         For a0 As Integer = 0 To a10
             bs4(a0) = bs((pos + Readstart4 + a0))
@@ -385,11 +381,11 @@ Public Class PatientRecord
 
         Console.Write((pos))
 
-        bs5_999 = BitConverter.ToString(New Byte(0) {bs((pos + Readstart5))})
+        lengthHex = BitConverter.ToString(New Byte(0) {bs((pos + Readstart5))})
 
-        bs5 = New Byte((Val("&H0" & bs5_999))) {}
+        bs5 = New Byte((Val("&H0" & lengthHex))) {}
 
-        Dim a11 As Integer = (Val("&H0" & bs5_999)) - 1
+        Dim a11 As Integer = (Val("&H0" & lengthHex)) - 1
 
 
         For a0 As Integer = 0 To a11
@@ -455,12 +451,6 @@ Public Class PatientRecord
         ret2 = Encoding.GetEncoding(50220).GetString(bs6)
         ret = ret.Replace(ChrW(1), "")
         ret2 = ret2.Replace(ChrW(1), "")
-        ret.Substring(0, 4)
-        ret.Substring(4, 2)
-        ret.Substring(6, 2)
-        ret2.Substring(0, 2)
-        ret2.Substring(2, 2)
-        ret2.Substring(4, 2)
 
         Dim ret_KENSA_NITIZI = ret2.Substring(0, 2) + ";" + ret2.Substring(2, 2) + ";" + ret2.Substring(4, 2)
 
@@ -513,9 +503,9 @@ Public Class PatientRecord
             Readstart8 = 5
         End If
 
-        aah = BitConverter.ToString(New Byte(0) {ElementLength})
+        lengthHex = BitConverter.ToString(New Byte(0) {ElementLength})
 
-        ElementSize = Val("&H0" & aah)
+        ElementSize = Val("&H0" & lengthHex)
 
         k = 0
 
@@ -670,11 +660,11 @@ Public Class PatientRecord
 
             Console.Write((pos))
 
-            aaf = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
+            lengthHex = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
 
-            idne = New Byte(Val("&H0" & aaf)) {}
+            idne = New Byte(Val("&H0" & lengthHex)) {}
 
-            Dim nnn As Integer = Val("&H0" & aaf) - 1
+            Dim nnn As Integer = Val("&H0" & lengthHex) - 1
 
             For i2 As Integer = 0 To nnn
                 idne(i2) = bs((pos + Readstart3 + i2))
@@ -736,11 +726,11 @@ Public Class PatientRecord
 
         End If
 
-        aaf = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
+        lengthHex = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
 
-        idne = New Byte(Val("&H0" & aaf)) {}
+        idne = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim n7 As Integer = Val("&H0" & aaf) - 1
+        Dim n7 As Integer = Val("&H0" & lengthHex) - 1
 
 
         For i2 As Integer = 0 To n7
@@ -756,25 +746,25 @@ Public Class PatientRecord
 
         If b9 = 1 Then
 
-            ret_SISETUMEI = Encoding.GetEncoding(50220).GetString(idne)
+            ret_NAME = Encoding.GetEncoding(50220).GetString(idne)
 
 
         Else
-            ret_SISETUMEI = Encoding.GetEncoding(932).GetString(idne)
+            ret_NAME = Encoding.GetEncoding(932).GetString(idne)
 
 
 
         End If
 
 
-        num15 = ret_SISETUMEI.Length
-        num16 = -1
+        nameLength = ret_NAME.Length
+        markPos = -1
 
         While True
 
-            num16 = ret_SISETUMEI.IndexOf("<", num16 + 1)
+            markPos = ret_NAME.IndexOf("<", markPos + 1)
 
-            If num16 = (-1) Then
+            If markPos = (-1) Then
 
 
                 Exit While
@@ -782,13 +772,13 @@ Public Class PatientRecord
             End If
 
             If ao = 0 Then
-                ao = num16 + 1
+                ao = markPos + 1
                 b10 = 1
 
             Else
 
                 If ap = 0 Then
-                    ap = num16 + 1
+                    ap = markPos + 1
                     b11 = 1
 
                 End If
@@ -799,12 +789,12 @@ Public Class PatientRecord
 
         If b10 = 0 Then
 
-            If ret_SISETUMEI.Contains("^") Then
-                NAME = ret_SISETUMEI
+            If ret_NAME.Contains("^") Then
+                NAME = ret_NAME
 
             Else
                 If b9 = 1 Then
-                    NAME = ret_SISETUMEI
+                    NAME = ret_NAME
 
                 Else
                     NAME = Encoding.GetEncoding(932).GetString(idne)
@@ -820,17 +810,17 @@ Public Class PatientRecord
 
         ElseIf (b10 = 1) And (b11 = 0) Then
 
-            NAME = ret_SISETUMEI.Substring(ao, num15 - ao - 1)
-            YOMIGANA = ret_SISETUMEI.Substring(0, ao - 1)
+            NAME = ret_NAME.Substring(ao, nameLength - ao - 1)
+            YOMIGANA = ret_NAME.Substring(0, ao - 1)
             YOMIGANA = Replace(YOMIGANA, "", "")
             YOMIGANA = YOMIGANA.Replace("^", "!")
 
 
         ElseIf (b10 = 1) And (b11 = 1) Then
 
-            NAME = ret_SISETUMEI.Substring(ao, ap - ao - 1)
+            NAME = ret_NAME.Substring(ao, ap - ao - 1)
 
-            YOMIGANA = ret_SISETUMEI.Substring(ap, num15 - ap - 1)
+            YOMIGANA = ret_NAME.Substring(ap, nameLength - ap - 1)
             YOMIGANA = Replace(YOMIGANA, "", "")
             YOMIGANA = YOMIGANA.Replace("^", "!")
 
@@ -892,12 +882,12 @@ Public Class PatientRecord
 
         End If
 
-        aaf = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
+        lengthHex = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
 
-        Dim ten As Integer = Val("&H0" & aaf)
-        idne = New Byte(ten) {}
+        Dim idLength As Integer = Val("&H0" & lengthHex)
+        idne = New Byte(idLength) {}
 
-        Dim n10 As Integer = Val("&H0" & aaf) - 1
+        Dim n10 As Integer = Val("&H0" & lengthHex) - 1
 
         For i2 As Integer = 0 To n10
             idne(i2) = bs((pos + Readstart3 + i2))
@@ -911,7 +901,7 @@ Public Class PatientRecord
 
         ID = ret_ID
 
-        If ten = 0 Then
+        If idLength = 0 Then
 
             k = pos + 1
             While True
@@ -956,28 +946,27 @@ Public Class PatientRecord
 
             End If
 
-            aaf = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
+            lengthHex = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
 
-            bs15 = New Byte(Val("&H0" & aaf)) {}
+            bs15 = New Byte(Val("&H0" & lengthHex)) {}
 
-            Dim nn0 As Integer = Val("&H0" & aaf) - 1
+            Dim nn0 As Integer = Val("&H0" & lengthHex) - 1
 
             For i2 As Integer = 0 To nn0
                 If bs(pos + Readstart3 + i2) = &H20 Then
 
 
-                    num8 = i2
+                    idSize = i2
                     Exit For
                 End If
 
                 bs15(i2) = bs(pos + Readstart3 + i2)
-                num8 = (i2 + 1)
+                idSize = (i2 + 1)
             Next
 
-            bs6 = New Byte((num8 - 1)) {}
-            Dim num85 As Integer = (num8 - 1)
+            bs6 = New Byte((idSize - 1)) {}
 
-            For i2 As Integer = 0 To num85
+            For i2 As Integer = 0 To idSize - 1
                 bs6(i2) = bs((pos + Readstart3 + i2))
             Next
 
@@ -1037,20 +1026,20 @@ Public Class PatientRecord
 
         End If
 
-        aaf = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
+        lengthHex = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
 
-        bs3 = New Byte(Val("&H0" & aaf)) {}
+        bs3 = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim nn1 As Integer = Val("&H0" & aaf) - 1
+        Dim nn1 As Integer = Val("&H0" & lengthHex) - 1
         For i2 As Integer = 0 To nn1
             bs3(i2) = bs((pos + Readstart3 + i2))
         Next
 
-        tex1 = Encoding.GetEncoding(50220).GetString(bs3)
+        birthDateText = Encoding.GetEncoding(50220).GetString(bs3)
 
         Try
-            Birth_day = Date.ParseExact(Format(CInt(tex1)), "yyyyMMdd", _culture)
-            Birth_day_str = CStr(ut.JIKAN_KEIKA_PH3(tex1, 1))
+            Birth_day = Date.ParseExact(Format(CInt(birthDateText)), "yyyyMMdd", _culture)
+            Birth_day_str = CStr(ut.JIKAN_KEIKA_PH3(birthDateText, 1))
 
         Catch ex2 As Exception
             k = pos + 1
@@ -1093,22 +1082,22 @@ Public Class PatientRecord
 
             End If
 
-            century = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
+            lengthHex = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
 
-            bs6 = New Byte(Val("&H0" & century)) {}
+            bs6 = New Byte(Val("&H0" & lengthHex)) {}
 
-            Dim n6 As Integer = Val("&H0" & century) - 1
+            Dim n6 As Integer = Val("&H0" & lengthHex) - 1
 
             For i2 As Integer = 0 To n6
                 bs6(i2) = bs((pos + Readstart3 + i2))
 
             Next
 
-            tex1 = Encoding.GetEncoding(50220).GetString(bs6)
-            Birth_day_str = CStr(ut.JIKAN_KEIKA_PH3(tex1, 1))
+            birthDateText = Encoding.GetEncoding(50220).GetString(bs6)
+            Birth_day_str = CStr(ut.JIKAN_KEIKA_PH3(birthDateText, 1))
 
             Try
-                Birth_day = Date.ParseExact(Format(CInt(tex1)), "yyyyMMdd", _culture)
+                Birth_day = Date.ParseExact(Format(CInt(birthDateText)), "yyyyMMdd", _culture)
             Catch ex3 As Exception
 
             End Try
@@ -1160,20 +1149,20 @@ Public Class PatientRecord
 
         End If
 
-        aaf = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
+        lengthHex = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
 
-        idne = New Byte(Val("&H0" & aaf)) {}
+        idne = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim nn5 As Integer = Val("&H0" & aaf) - 1
+        Dim nn5 As Integer = Val("&H0" & lengthHex) - 1
         For i2 As Integer = 0 To nn5
             idne(i2) = bs((pos + Readstart3 + i2))
         Next
 
-        ret_ID = Encoding.GetEncoding(50220).GetString(idne)
+        ret_SEX = Encoding.GetEncoding(50220).GetString(idne)
 
-        If ret_ID.Contains("L") Then
+        If ret_SEX.Contains("L") Then
             SEX = "女"
-        ElseIf ret_ID.Contains("G") Then
+        ElseIf ret_SEX.Contains("G") Then
             SEX = "男"
         End If
 
@@ -1222,11 +1211,11 @@ Public Class PatientRecord
         End If
         Console.Write((pos))
 
-        aaf = BitConverter.ToString(New Byte(0) {bs((pos + Readstart6))})
+        lengthHex = BitConverter.ToString(New Byte(0) {bs((pos + Readstart6))})
 
-        bs30_1 = New Byte(Val("&H0" & aaf)) {}
+        bs30_1 = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim aa0 As Integer = Val("&H0" & aaf) - 1
+        Dim aa0 As Integer = Val("&H0" & lengthHex) - 1
         For i2 As Integer = 0 To aa0
             bs30_1(i2) = bs((pos + Readstart7 + i2))
         Next
@@ -1299,11 +1288,11 @@ Public Class PatientRecord
         End If
         Console.Write((pos))
 
-        aaf = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
+        lengthHex = BitConverter.ToString(New Byte(0) {bs((pos + Readstart2))})
 
-        bs14 = New Byte(Val("&H0" & aaf)) {}
+        bs14 = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim nn7 As Integer = Val("&H0" & aaf) - 1
+        Dim nn7 As Integer = Val("&H0" & lengthHex) - 1
 
         For i2 As Integer = 0 To nn7
             bs14(i2) = bs((pos + Readstart3 + i2))
