@@ -73,6 +73,7 @@ Public Class PatientRecord
         Dim FLAG_Found As Boolean
         Dim idns() As Byte
         Dim lengthHex As String
+        Dim lastIndex As Integer
         Dim idne() As Byte
         Dim Readstart2 As Byte
         Dim bs3() As Byte
@@ -192,9 +193,9 @@ Public Class PatientRecord
 
         idne = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim n As Integer = Val("&H0" & lengthHex) - 1
+        lastIndex = Val("&H0" & lengthHex) - 1
         i = 0
-        While i <= n
+        While i <= lastIndex
             idne(i) = bs(pos + Readstart2 + i)
             i += 1
         End While
@@ -253,8 +254,8 @@ Public Class PatientRecord
 
         bs3 = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim nnn2 As Integer = Val("&H0" & lengthHex) - 1
-        For aas As Integer = 0 To nnn2
+        lastIndex = Val("&H0" & lengthHex) - 1
+        For aas As Integer = 0 To lastIndex
 
             bs3(aas) = bs(pos + 9 + aas - b0)
         Next
@@ -315,9 +316,9 @@ Public Class PatientRecord
 
         bs4 = New Byte((Val("&H0" & lengthHex))) {}
 
-        Dim a10 As Integer = (Val("&H0" & lengthHex)) - 1
+        lastIndex = (Val("&H0" & lengthHex)) - 1
 
-        For a0 As Integer = 0 To a10
+        For a0 As Integer = 0 To lastIndex
             bs4(a0) = bs((pos + Readstart4 + a0))
         Next
 
@@ -385,10 +386,10 @@ Public Class PatientRecord
 
         bs5 = New Byte((Val("&H0" & lengthHex))) {}
 
-        Dim a11 As Integer = (Val("&H0" & lengthHex)) - 1
+        lastIndex = (Val("&H0" & lengthHex)) - 1
 
 
-        For a0 As Integer = 0 To a11
+        For a0 As Integer = 0 To lastIndex
             bs5(a0) = bs(pos + Readstart6 + a0)
 
         Next
@@ -441,9 +442,9 @@ Public Class PatientRecord
 
         bs6 = New Byte(Val("&H0" & BitConverter.ToString(New Byte(0) {bs((pos + Readstart9))}))) {}
 
-        Dim n2 As Integer = Val("&H0" & BitConverter.ToString(New Byte(0) {bs((pos + Readstart9))})) - 1
+        lastIndex = Val("&H0" & BitConverter.ToString(New Byte(0) {bs((pos + Readstart9))})) - 1
 
-        For i2 As Integer = 0 To n2
+        For i2 As Integer = 0 To lastIndex
 
             bs6(i2) = bs((pos + Readstart10 + i2))
         Next
@@ -552,9 +553,9 @@ Public Class PatientRecord
 
         bs6 = New Byte(Val("&H0" & BitConverter.ToString(New Byte(0) {bs((pos + Readstart8 - b7))}))) {}
 
-        Dim n4 As Integer = Val("&H0" & BitConverter.ToString(New Byte(0) {bs((pos + Readstart8 - b7))})) - 1
+        lastIndex = Val("&H0" & BitConverter.ToString(New Byte(0) {bs((pos + Readstart8 - b7))})) - 1
 
-        For i2 As Integer = 0 To n4
+        For i2 As Integer = 0 To lastIndex
             bs6(i2) = bs(pos + 9 + i2 - b7)
         Next
 
@@ -601,9 +602,9 @@ Public Class PatientRecord
 
         bs6 = New Byte(Val("&H0" & BitConverter.ToString(New Byte(0) {bs((pos + Readstart8 - b8))}))) {}
 
-        Dim n5 As Integer = Val("&H0" & BitConverter.ToString(New Byte(0) {bs((pos + Readstart8 - b8))})) - 1
+        lastIndex = Val("&H0" & BitConverter.ToString(New Byte(0) {bs((pos + Readstart8 - b8))})) - 1
 
-        For i2 As Integer = 0 To n5
+        For i2 As Integer = 0 To lastIndex
             bs6(i2) = bs(pos + 9 + i2 - b8)
         Next
 
@@ -664,9 +665,9 @@ Public Class PatientRecord
 
             idne = New Byte(Val("&H0" & lengthHex)) {}
 
-            Dim nnn As Integer = Val("&H0" & lengthHex) - 1
+            lastIndex = Val("&H0" & lengthHex) - 1
 
-            For i2 As Integer = 0 To nnn
+            For i2 As Integer = 0 To lastIndex
                 idne(i2) = bs((pos + Readstart3 + i2))
             Next
 
@@ -730,14 +731,14 @@ Public Class PatientRecord
 
         idne = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim n7 As Integer = Val("&H0" & lengthHex) - 1
+        lastIndex = Val("&H0" & lengthHex) - 1
 
 
-        For i2 As Integer = 0 To n7
+        For i2 As Integer = 0 To lastIndex
             idne(i2) = bs((pos + Readstart3 + i2))
         Next
 
-        For i2 As Integer = 0 To n7
+        For i2 As Integer = 0 To lastIndex
             If bs(pos + Readstart3 + i2) = &H1B Then
                 b9 = 1
                 Exit For
@@ -887,9 +888,9 @@ Public Class PatientRecord
         Dim idLength As Integer = Val("&H0" & lengthHex)
         idne = New Byte(idLength) {}
 
-        Dim n10 As Integer = Val("&H0" & lengthHex) - 1
+        lastIndex = Val("&H0" & lengthHex) - 1
 
-        For i2 As Integer = 0 To n10
+        For i2 As Integer = 0 To lastIndex
             idne(i2) = bs((pos + Readstart3 + i2))
         Next
 
@@ -950,9 +951,9 @@ Public Class PatientRecord
 
             bs15 = New Byte(Val("&H0" & lengthHex)) {}
 
-            Dim nn0 As Integer = Val("&H0" & lengthHex) - 1
+            lastIndex = Val("&H0" & lengthHex) - 1
 
-            For i2 As Integer = 0 To nn0
+            For i2 As Integer = 0 To lastIndex
                 If bs(pos + Readstart3 + i2) = &H20 Then
 
 
@@ -1030,8 +1031,8 @@ Public Class PatientRecord
 
         bs3 = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim nn1 As Integer = Val("&H0" & lengthHex) - 1
-        For i2 As Integer = 0 To nn1
+        lastIndex = Val("&H0" & lengthHex) - 1
+        For i2 As Integer = 0 To lastIndex
             bs3(i2) = bs((pos + Readstart3 + i2))
         Next
 
@@ -1086,9 +1087,9 @@ Public Class PatientRecord
 
             bs6 = New Byte(Val("&H0" & lengthHex)) {}
 
-            Dim n6 As Integer = Val("&H0" & lengthHex) - 1
+            lastIndex = Val("&H0" & lengthHex) - 1
 
-            For i2 As Integer = 0 To n6
+            For i2 As Integer = 0 To lastIndex
                 bs6(i2) = bs((pos + Readstart3 + i2))
 
             Next
@@ -1153,8 +1154,8 @@ Public Class PatientRecord
 
         idne = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim nn5 As Integer = Val("&H0" & lengthHex) - 1
-        For i2 As Integer = 0 To nn5
+        lastIndex = Val("&H0" & lengthHex) - 1
+        For i2 As Integer = 0 To lastIndex
             idne(i2) = bs((pos + Readstart3 + i2))
         Next
 
@@ -1215,8 +1216,8 @@ Public Class PatientRecord
 
         bs30_1 = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim aa0 As Integer = Val("&H0" & lengthHex) - 1
-        For i2 As Integer = 0 To aa0
+        lastIndex = Val("&H0" & lengthHex) - 1
+        For i2 As Integer = 0 To lastIndex
             bs30_1(i2) = bs((pos + Readstart7 + i2))
         Next
 
@@ -1292,9 +1293,9 @@ Public Class PatientRecord
 
         bs14 = New Byte(Val("&H0" & lengthHex)) {}
 
-        Dim nn7 As Integer = Val("&H0" & lengthHex) - 1
+        lastIndex = Val("&H0" & lengthHex) - 1
 
-        For i2 As Integer = 0 To nn7
+        For i2 As Integer = 0 To lastIndex
             bs14(i2) = bs((pos + Readstart3 + i2))
         Next
 
